@@ -1,7 +1,7 @@
 #!/bin/bash
 # Installs Mono, Xvfb, xdotool (tests) and MariaDB from Debian's packages, starts MariaDB on this machine,
-# gives root the password of Atualizacao's connection string, loads src/atualizacoes.sql
-# and points servidor_local (Mono's registry) at this machine. Safe to run twice.
+# gives root a password, loads src/atualizacoes.sql, and writes servidor_local (this machine)
+# and senha_banco (root's password) into Mono's registry. Safe to run twice.
 set -e
 cd "$(dirname "$0")"
 
@@ -20,5 +20,5 @@ mysql -uroot -e "ALTER USER root@localhost IDENTIFIED VIA mysql_native_password 
 mysql -uroot < src/atualizacoes.sql
 
 mkdir -p /etc/mono/registry/LocalMachine/software/automatiza
-echo '<values><value name="servidor_local" type="string">127.0.0.1</value></values>' \
+echo '<values><value name="servidor_local" type="string">127.0.0.1</value><value name="senha_banco" type="string">&lt;db-password&gt;</value></values>' \
     > /etc/mono/registry/LocalMachine/software/automatiza/values.xml

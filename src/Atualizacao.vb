@@ -7,7 +7,7 @@ Public Class Atualizacao
 
     Public Sub New()
         Dim key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Automatiza", False)
-        _conexaoBancoDados = "Server=" & key.GetValue("servidor_local") & ";User=root;Password=<db-password>;Database=atualizacoes;Connection Timeout=60;Default Command Timeout=120;SslMode = none;"
+        _conexaoBancoDados = "Server=" & key.GetValue("servidor_local") & ";User=root;Password=" & key.GetValue("senha_banco") & ";Database=atualizacoes;Connection Timeout=60;Default Command Timeout=120;SslMode = Preferred;"
     End Sub
 
     Public Sub Atualizar()
@@ -26,7 +26,7 @@ Public Class Atualizacao
                 versoes.Add(versao)
             End If
 
-            If versao.Versao < arquivoAtual.Versao Then
+            If arquivoAtual.Disponivel AndAlso versao.Versao < arquivoAtual.Versao Then
                 Dim nomeArquivo As String
                 If String.IsNullOrEmpty(arquivoAtual.Diretorio) Then
                     nomeArquivo = arquivoAtual.Nome

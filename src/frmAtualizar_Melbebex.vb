@@ -12,6 +12,7 @@ Public Class frmAtualizar_Melbebex
             If processos.Any() Then
                 For Each proc As Process In processos
                     proc.Kill()
+                    proc.WaitForExit()
                 Next
                 Return True
             End If
@@ -27,9 +28,10 @@ Public Class frmAtualizar_Melbebex
     Private Sub frmAguarde_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         ' Minus one keeps the right and bottom border edges inside the form.
         Dim Ret As New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
-        Dim pCor As New Pen(New SolidBrush(Color.FromArgb(11, 130, 220)), 1)
-        pCor.Alignment = PenAlignment.Center
-        e.Graphics.DrawRectangle(pCor, Ret)
+        Using pCor As New Pen(Color.FromArgb(11, 130, 220), 1)
+            pCor.Alignment = PenAlignment.Center
+            e.Graphics.DrawRectangle(pCor, Ret)
+        End Using
     End Sub
 
     Private Async Sub frmAtualizar_Melbebex_Load(sender As Object, e As EventArgs) Handles MyBase.Load

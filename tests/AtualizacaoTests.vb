@@ -10,8 +10,9 @@ Public Class AtualizacaoTests
     Implements IDisposable
 
     Private ReadOnly pasta As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private ReadOnly conexao As String = "Server=" & Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Automatiza").GetValue("servidor_local") &
-        ";User=root;Password=<db-password>;Database=atualizacoes;SslMode=none;"
+    Private Shared ReadOnly chave As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Automatiza")
+    Private ReadOnly conexao As String = "Server=" & chave.GetValue("servidor_local") &
+        ";User=root;Password=" & chave.GetValue("senha_banco") & ";Database=atualizacoes;SslMode=none;"
 
     Public Sub New()
         Directory.CreateDirectory(pasta)
@@ -34,7 +35,7 @@ Public Class AtualizacaoTests
         End Using
     End Sub
 
-    Private Sub Publicar(nome As String, diretorio As String, versao As Integer, conteudo As String, Optional compactar As Boolean = True)
+    Private Sub Publicar(nome As String, diretorio As String, versao As Integer, conteudo As String, Optional compactar As Boolean = True, Optional disponivel As Boolean = True)
         Dim arquivo As Byte() = Encoding.UTF8.GetBytes(conteudo)
         If compactar Then
             Using saida As New MemoryStream()
@@ -44,16 +45,18 @@ Public Class AtualizacaoTests
                 arquivo = saida.ToArray()
             End Using
         End If
-        Executar("REPLACE INTO arquivos_melbebex (arcoNome, arcoDiretorio, arcoVersao, arcoArquivo) VALUES (@p0, @p1, @p2, @p3)",
-                 nome, diretorio, versao, arquivo)
+        Executar("REPLACE INTO arquivos_melbebex (arcoNome, arcoDiretorio, arcoVersao, arcoArquivo, arcoDisponivel) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                 nome, diretorio, versao, arquivo, disponivel)
     End Sub
 
     Private Function Iniciar(programa As String, argumentos As String) As Process
         Return Process.Start(New ProcessStartInfo(programa, argumentos) With {.WorkingDirectory = pasta, .UseShellExecute = False})
     End Function
 
+    Private Shared ReadOnly executavel As String = New Uri(GetType(Atualizacao).Assembly.CodeBase).LocalPath
+
     Private Function IniciarAtualizador() As Process
-        Return Iniciar("mono", """" & New Uri(GetType(Atualizacao).Assembly.CodeBase).LocalPath & """")
+        Return Iniciar("mono", """" & executavel & """")
     End Function
 
     Private Function Ler(ParamArray caminho As String()) As String
@@ -77,6 +80,12 @@ Public Class AtualizacaoTests
         Assert.All(programas, Sub(p) Assert.True(p.WaitForExit(5000)))
         Assert.Equal("ola", Ler("leia.txt"))
         Assert.Contains("""leia.txt""", Ler("Versao.json"))
+
+        ' The database password comes from the registry; the shipped program does not hold it.
+        Dim binario = File.ReadAllBytes(executavel)
+        For Each inicio In {0, 1}
+            Assert.DoesNotContain(chave.GetValue("senha_banco"), Encoding.Unicode.GetString(binario, inicio, binario.Length - inicio))
+        Next
     End Sub
 
     <Fact>
@@ -97,8 +106,10 @@ Public Class AtualizacaoTests
         File.WriteAllText(Path.Combine(pasta, "leia.txt"), "local")
         Publicar("leia.txt", "", 1, "ola de novo")
         Publicar("p.dll", "plugins", 3, "plugin 3")
+        Publicar("novo.txt", "", 1, "indisponivel", disponivel:=False)
         tarefa.Atualizar()
 
+        Assert.False(File.Exists(Path.Combine(pasta, "novo.txt")))
         Assert.Equal("local", Ler("leia.txt"))
         Assert.Equal("plugin 3", Ler("plugins", "p.dll"))
         Assert.Contains("""Versao"":3", Ler("Versao.json"))
