@@ -27,16 +27,12 @@ Public Class Atualizacao
             End If
 
             If arquivoAtual.Disponivel AndAlso versao.Versao < arquivoAtual.Versao Then
-                Dim nomeArquivo As String
-                If String.IsNullOrEmpty(arquivoAtual.Diretorio) Then
-                    nomeArquivo = arquivoAtual.Nome
-                Else
+                If Not String.IsNullOrEmpty(arquivoAtual.Diretorio) Then
                     If Not Directory.Exists(arquivoAtual.Diretorio) Then
                         Directory.CreateDirectory(arquivoAtual.Diretorio)
                     End If
-                    nomeArquivo = arquivoAtual.Nome
                 End If
-                SalvarArquivo(nomeArquivo, arquivoAtual.Arquivo)
+                SalvarArquivo(arquivoAtual.Nome, arquivoAtual.Arquivo)
                 versao.Versao = arquivoAtual.Versao
             End If
         Next
