@@ -25,7 +25,7 @@ Public Class frmAtualizar_Melbebex
         Process.Start(nomeProcesso)
     End Sub
 
-    Private Sub frmAguarde_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub frmAtualizar_Melbebex_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         ' Minus one keeps the right and bottom border edges inside the form.
         Dim Ret As New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
         Using pCor As New Pen(Color.FromArgb(11, 130, 220), 1)
